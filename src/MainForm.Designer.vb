@@ -88,8 +88,8 @@ Partial Class MainForm
         Me.btnStatus.Location = New System.Drawing.Point(12, 168)
         Me.btnStatus.Size = New System.Drawing.Size(100, 25)
         Me.btnStatus.Text = "Status"
-        Me.lblDeviceStatus.AutoSize = True
-        Me.lblDeviceStatus.Location = New System.Drawing.Point(122, 174)
+        Me.lblDeviceStatus.Size = New System.Drawing.Size(300, 20)
+        Me.lblDeviceStatus.Location = New System.Drawing.Point(122, 172)
         Me.txtResult.Location = New System.Drawing.Point(12, 200)
         Me.txtResult.Multiline = True
         Me.txtResult.ReadOnly = True

@@ -45,8 +45,9 @@ Public Class JobTests
         AddHandler tmr.Tick,
             Sub()
                 Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not TypeOf f Is MainForm)
-                If box Is Nothing OrElse lstSeen.Count >= strAnswers.Length Then Return
+                If box Is Nothing Then Return
                 lstSeen.Add(box.Text & "|" & box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box).ToString())
+                If lstSeen.Count = strAnswers.Length Then tmr.Stop()
                 box.Controls.OfType(Of Button)().First(Function(b) b.Text = strAnswers(lstSeen.Count - 1)).PerformClick()
             End Sub
         tmr.Start()
