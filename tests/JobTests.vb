@@ -28,11 +28,10 @@ Public Class JobTests
         End Function
     End Class
 
-    Private Function StartForm() As MainForm
+    Private Sub StartForm()
         m_objForm = New MainForm()
         m_objForm.Show()
-        Return m_objForm
-    End Function
+    End Sub
 
     Private Sub PutInSlot(ByVal strName As String, ByVal strContent As String)
         File.WriteAllText(Path.Combine(m_strPrinter, strName), strContent)
