@@ -109,7 +109,7 @@ Public Class APIControl
         Return strMicr
     End Function
 
-    Public Function ReadStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataTyoe As MsrwIBMDataType, ByVal bSave As Boolean) As String
+    Public Function ReadStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataType As MsrwIBMDataType, ByVal bSave As Boolean) As String
         Dim readdata() As Byte = Nothing
         Dim strStripeData As String = ""
         Dim strSaveData As String = ""
@@ -121,7 +121,7 @@ Public Class APIControl
         CheckResponse(m_objMfDevice.LockPort(0), "LockPort(0)")
         If (m_ErrFlag) Then Return strStripeData
 
-        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataTyoe)
+        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataType)
 
         ' Unlike the write and clear paths, a setting failure here shows no dialog; it is reported
         ' only through the returned text.
@@ -175,12 +175,12 @@ Public Class APIControl
         Return strStripeData
     End Function
 
-    Public Sub WriteStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataTyoe As MsrwIBMDataType, ByVal strWrite As String)
+    Public Sub WriteStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataType As MsrwIBMDataType, ByVal strWrite As String)
 
         CheckResponse(m_objMfDevice.LockPort(0), "LockPort(0)")
         If m_ErrFlag = True Then Return
 
-        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataTyoe)
+        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataType)
         CheckResponse(m_objMfDevice.MSRWSetting(m_objMfMsrw), "MSRWSetting(m_objMfMsrw)")
         If m_ErrFlag = True Then
             CheckResponse(m_objMfDevice.UnlockPort(), "UnlockPort()")
@@ -194,12 +194,12 @@ Public Class APIControl
         CheckResponse(m_objMfDevice.UnlockPort(), "UnlockPort()")
     End Sub
 
-    Public Sub ClearStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataTyoe As MsrwIBMDataType)
+    Public Sub ClearStripe(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataType As MsrwIBMDataType)
 
         CheckResponse(m_objMfDevice.LockPort(0), "LockPort(0)")
         If m_ErrFlag = True Then Return
 
-        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataTyoe)
+        ConfigureMSRW(eMsrwFormat, eMsrwIBMDataType)
         CheckResponse(m_objMfDevice.MSRWSetting(m_objMfMsrw), "MSRWSetting(m_objMfMsrw)")
         If m_ErrFlag = True Then
             CheckResponse(m_objMfDevice.UnlockPort(), "UnlockPort()")
@@ -232,11 +232,11 @@ Public Class APIControl
         If m_ErrFlag = True Then Return
     End Sub
 
-    Private Sub ConfigureMSRW(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataTyoe As MsrwIBMDataType)
+    Private Sub ConfigureMSRW(ByVal eMsrwFormat As MsrwFormat, ByVal eMsrwIBMDataType As MsrwIBMDataType)
         ' This only fills m_objMfMsrw; nothing reaches the device until MSRWSetting is called with
         ' it.
         m_objMfMsrw.RecordFormat = eMsrwFormat
-        m_objMfMsrw.IBMDataType = eMsrwIBMDataTyoe
+        m_objMfMsrw.IBMDataType = eMsrwIBMDataType
         ' Zero retries and a single block.
         m_objMfMsrw.ReadRetry = 0
         m_objMfMsrw.WriteAndClearRetry = 0
