@@ -143,7 +143,7 @@ Public Class APIControl
                 'Call MSRWGetStripeData(1, readdata,iLen, iDetail) to get MSR data on Track 1
                 'Call MSRWGetStripeData(2, readdata,iLen, iDetail) to get MSR data on Track 2
                 'Call MSRWGetStripeData(3, readdata,iLen, iDetail) to get MSR data on Track 3
-                errCode = CType(m_objMfDevice.MSRWGetStripeData(1, readdata, iLen, iDetail), ErrorCode)
+                errCode = m_objMfDevice.MSRWGetStripeData(1, readdata, iLen, iDetail)
 
                 If iLen <> 0 Then
                     ' Decodes all but the final byte of the buffer, so iLen 5 yields a 4-character
@@ -323,7 +323,7 @@ Public Class APIControl
     Private Sub CheckResponse(ByVal errCode As ErrorCode, ByVal strmessage As String)
         m_ErrFlag = False
 
-        If CType(errCode, ErrorCode) <> CType(0, ErrorCode) Then
+        If errCode <> CType(0, ErrorCode) Then
             MessageBox.Show(strmessage, errCode.ToString, MessageBoxButtons.OK, MessageBoxIcon.Error)
             m_ErrFlag = True
         End If
