@@ -301,14 +301,13 @@ Public Class APIControl
     End Sub
 
     Public Function GetStatus() As EscMcASB()
-        Dim count As Integer = 0
-        Dim escMcAsb As EscMcASB() = Nothing
+        Dim eStatus As EscMcASB() = Nothing
 
-        escMcAsb = m_objMfDevice.MultiStatus
+        eStatus = m_objMfDevice.MultiStatus
 
         ' LastError is read after MultiStatus so that it reports that property access.
         CheckResponse(m_objMfDevice.LastError, "MultiStatus")
-        Return escMcAsb
+        Return eStatus
     End Function
     Private Sub MultiStatus(ByVal eEscMcASBType As EscMcASBType, ByVal eEscMcASB As EscMcASB, ByVal str As String) Handles m_objMfDevice.MultiStatusCallback
         ' m_objMainForm is used without a null check, so MainFormItem must be called before status
