@@ -1,4 +1,4 @@
-' One test for each job of JOBS.md, through MainForm and APIControl as the program joins them, on a
+' One test for each job of the program, through MainForm and APIControl as the program joins them, on a
 ' stand-in printer folder that each test makes; then the rules that the jobs rest on.
 Public Class JobTests
     Implements IDisposable
@@ -54,7 +54,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub Job01_StartOpensMainWindowAndConnects()
+    Public Sub StartOpensMainWindowAndConnects()
         m_objForm = CType(New TestApplication().CreateMainForm(), MainForm)
         m_objForm.Show()
         Assert.True(m_objForm.Visible)
@@ -62,7 +62,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job02_ConnectFailureRetriesOnOkAndEndsOnCancel()
+    Public Sub ConnectFailureRetriesOnOkAndEndsOnCancel()
         Directory.Delete(m_strPrinter)
         Dim lstBoxes As List(Of String) = AnswerBoxes("OK", "Cancel")
         StartForm()
@@ -72,7 +72,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job03_ReadMicrShowsTextInPickedFont()
+    Public Sub ReadMicrShowsTextInPickedFont()
         PutInSlot("cheque.txt", "E12 3D" & vbLf & "second line")
         StartForm()
         m_objForm.cmbMicrType.SelectedItem = MfMicrType.OCR
@@ -83,7 +83,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job04_SaveMicrWritesMicrTxt()
+    Public Sub SaveMicrWritesMicrTxt()
         PutInSlot("cheque.txt", "A123B")
         StartForm()
         m_objForm.chkMicrSave.Checked = True
@@ -94,7 +94,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job05_ReadStripeShowsText()
+    Public Sub ReadStripeShowsText()
         PutInSlot("passbook.txt", "ACCT 1234")
         StartForm()
         m_objForm.btnReadStripe.PerformClick()
@@ -103,7 +103,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job06_SaveStripeWritesMsrTxt()
+    Public Sub SaveStripeWritesMsrTxt()
         PutInSlot("passbook.txt", "ACCT 1234")
         StartForm()
         m_objForm.cmbFormat.SelectedItem = MsrwFormat.ISO7811
@@ -116,7 +116,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job07_WriteStripeWritesTypedText()
+    Public Sub WriteStripeWritesTypedText()
         PutInSlot("passbook.txt", "")
         StartForm()
         m_objForm.txtStripeData.Text = "NEW 42"
@@ -125,7 +125,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_ClearStripeEmptiesIt()
+    Public Sub ClearStripeEmptiesIt()
         PutInSlot("passbook.txt", "OLD")
         StartForm()
         m_objForm.btnClearStripe.PerformClick()
@@ -133,7 +133,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job09_GetStatusListsEntries()
+    Public Sub GetStatusListsEntries()
         PutInSlot("cheque.txt", "1")
         StartForm()
         m_objForm.btnStatus.PerformClick()
@@ -141,7 +141,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_StatusCallbackShowsInWindow()
+    Public Sub StatusCallbackShowsInWindow()
         StartForm()
         PutInSlot("passbook.txt", "")
         m_objForm.btnReadStripe.PerformClick()
@@ -149,7 +149,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_CloseCancelsCallbacksAndClosesPrinter()
+    Public Sub CloseCancelsCallbacksAndClosesPrinter()
         StartForm()
         Dim objAPIControl As Object = GetType(MainForm).GetField("m_objAPIControl", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(m_objForm)
         Dim objDevice As MFDevice = CType(GetType(APIControl).GetProperty("m_objMfDevice", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(objAPIControl), MFDevice)
@@ -160,7 +160,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_FailedCallShowsCallAndCode()
+    Public Sub FailedCallShowsCallAndCode()
         StartForm()
         Dim lstBoxes As List(Of String) = AnswerBoxes("OK")
         m_objForm.txtStripeData.Text = "X"
